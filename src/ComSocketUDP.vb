@@ -133,8 +133,6 @@ Public Class ComSocketUdp
             Return err.Message
         End Try
 
-        msg = System.Text.Encoding.UTF8.GetString(data)
-
         ' The message length is the count of bytes before the first zero, capped at the 1024-byte
         ' buffer. For example, "ok" followed by zeros gives idx = 2.
         idx = 0
@@ -147,9 +145,8 @@ Public Class ComSocketUdp
             If (idx > 1023) Then Exit Do
         Loop
 
-        ' idx counts bytes but is used as a character count. The two only agree when every
-        ' character is one UTF-8 byte.
-        msg = msg.Substring(0, idx)
+        ' The message is the first idx bytes, decoded.
+        msg = System.Text.Encoding.UTF8.GetString(data, 0, idx)
 
         Return msg
     End Function

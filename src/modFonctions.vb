@@ -133,7 +133,7 @@ ErrHandler:
     End Function
 
     Function TimingFooterTEMPOTXT() As String
-        TimingFooterTEMPOTXT = TimingEntryTEMPOTXT(0, "END")
+        TimingFooterTEMPOTXT = TimingEntryTEMPOTXT(0, """END""")
     End Function
 
     'Fonction Gérant la pause
