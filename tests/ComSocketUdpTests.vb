@@ -17,7 +17,7 @@ Public Class ComSocketUdpTests
         Assert.Equal("start", RoundTrip("start"))
 
         Dim waiting = Task.Run(AddressOf receiver.Recevoir)
-        Thread.Sleep(500)
+        Await(Function() Listening(10011))
         receiver.StopperReception()
         Assert.True(waiting.Wait(5000))
     End Sub

@@ -18,17 +18,9 @@ Public Class ShowTests
         Directory.Delete(folder, True)
     End Sub
 
-    Private Shared Sub Await(ByVal condition As Func(Of Boolean))
-        Dim watch = Stopwatch.StartNew()
-        Do Until condition()
-            Assert.True(watch.ElapsedMilliseconds < 10000, "timed out")
-            Thread.Sleep(10)
-        Loop
-    End Sub
-
     ' The add-in binds its port anew for each message, so wait until it listens.
     Private Sub Say(ByVal text As String)
-        Await(Function() File.ReadAllText("/proc/net/udp").Contains("0100007F:2710"))
+        Await(Function() Listening(10000))
         Dim data = Encoding.UTF8.GetBytes(text)
         recorder.Send(data, data.Length, New IPEndPoint(IPAddress.Loopback, 10000))
     End Sub
