@@ -130,6 +130,7 @@ Public Class ComSocketUdp
             vbSock_recep.Close()
 
         Catch err As Exception
+            If Not vbSock_recep Is Nothing Then vbSock_recep.Close()
             Return err.Message
         End Try
 
@@ -166,13 +167,15 @@ Public Class ComSocketUdp
     Public Function Envoyer(ByVal message As String) As String
         Dim buf() As Byte = System.Text.Encoding.UTF8.GetBytes(message.ToCharArray)
 
+        Dim vbSock_envoi As Socket = Nothing
         Try
-            Dim vbSock_envoi As New Socket(_IP_Addr.AddressFamily, SocketType.Dgram, ProtocolType.Udp)
+            vbSock_envoi = New Socket(_IP_Addr.AddressFamily, SocketType.Dgram, ProtocolType.Udp)
             vbSock_envoi.SendTo(buf, 0, buf.Length, SocketFlags.None, _ep_dest)
             vbSock_envoi.Close()
 
             Return Nothing
         Catch err As Exception
+            If Not vbSock_envoi Is Nothing Then vbSock_envoi.Close()
             Return err.Message
         End Try
     End Function

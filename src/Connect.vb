@@ -175,10 +175,8 @@ Public Class Connect
         If EnrgistrerFichier Then
             Dim numslide As Integer
 
-            ' The slide number is the slide selected in the first document window, plus the show
-            ' position, minus 1. For example, a show started from selected slide 5, now at
-            ' position 3, gives slide 7.
-            numslide = Wn.Application.ActivePresentation.Windows.Item(1).Selection.SlideRange.SlideNumber + Wn.View.CurrentShowPosition - 1
+            ' The slide number is that of the slide the show displays.
+            numslide = Wn.View.Slide.SlideNumber
             Dim m_titreslide As String
 
             If applicationObject.ActivePresentation.Slides(numslide).Shapes.HasTitle Then
@@ -199,7 +197,7 @@ Public Class Connect
         If EnrgistrerFichier Then
             Dim numslide As Integer
 
-            numslide = Wn.Application.ActivePresentation.Windows.Item(1).Selection.SlideRange.SlideNumber + Wn.View.CurrentShowPosition - 1
+            numslide = Wn.View.Slide.SlideNumber
             Dim m_titreslide As String
 
             If applicationObject.ActivePresentation.Slides(numslide).Shapes.HasTitle Then

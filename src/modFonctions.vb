@@ -74,7 +74,11 @@ Module modFonctions
                 message = Nothing
                 If Not CheminEnreg.Equals(String.Empty) Then
                     message = CheminEnreg & "\" & sTimingFileName
-                    System.IO.File.Copy(sPathTimingInfo, message)
+                    Try
+                        System.IO.File.Copy(sPathTimingInfo, message)
+                    Catch
+                        message = sPathTimingInfo
+                    End Try
                 Else
                     message = sPathTimingInfo
                 End If
@@ -187,6 +191,9 @@ ErrHandler:
         Catch ex As Threading.ThreadAbortException
             objCom.Dispose()
             objCom = Nothing
+        Catch ex As System.Exception
+            objCom.Dispose()
+            objCom = Nothing
         End Try
     End Sub
 
@@ -194,6 +201,7 @@ ErrHandler:
         objPpt = inAppliPpt
         objCom = New V3Capture.ComSocketUdp("127.0.0.1", 10000, 10001, 0)
         t = New System.Threading.Thread(AddressOf ThreadProc)
+        t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
     End Sub
 

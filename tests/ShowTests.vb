@@ -57,6 +57,30 @@ Public Class ShowTests
     End Sub
 
     <Fact>
+    Public Sub AShowStartedFromTheBeginningLogsItsOwnSlides()
+        app.CommandBars("Tools").Controls("V3 Capture").Execute()
+        app.Windows(1).Selection.SlideRange = app.ActivePresentation.Slides(2)
+        With app.ActivePresentation.SlideShowSettings
+            .StartingSlide = 1
+            .EndingSlide = 3
+        End With
+        Dim view = app.ActivePresentation.SlideShowSettings.Run().View
+        view.Next()
+        view.Next()
+        Assert.Equal({"00:00:00 1 ""Agenda""", "00:00:00 2 ""Étude à faire""", "00:00:00 3 ""Slide #3""", "00:00:00 ""END"""}, EndShow(view))
+    End Sub
+
+    <Fact>
+    Public Sub AStartThatFailsEndsListening()
+        app.Windows(1).Selection.SlideRange = Nothing
+        app.CommandBars("Tools").Controls("V3 Capture").Execute()
+        Say("start")
+        Await(Function() objCom Is Nothing)
+        app.Windows(1).Selection.SlideRange = app.ActivePresentation.Slides(1)
+        EndShow(StartShow())
+    End Sub
+
+    <Fact>
     Public Sub EachSlideShownAndTheEndAreLogged()
         Dim view = StartShow()
         view.Next()
