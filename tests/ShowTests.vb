@@ -31,8 +31,12 @@ Public Class ShowTests
     End Function
 
     ' Clicks the Tools button (the click reaches the add-in through the Standard one's Tag).
-    Private Function StartShow() As SlideShowView
+    Private Sub Click()
         app.CommandBars("Tools").Controls("V3 Capture").Execute()
+    End Sub
+
+    Private Function StartShow() As SlideShowView
+        Click()
         Say("start")
         Assert.Equal("slideshow", Hear())
         Return app.ActivePresentation.SlideShowWindow.View
@@ -58,13 +62,14 @@ Public Class ShowTests
 
     <Fact>
     Public Sub AShowStartedFromTheBeginningLogsItsOwnSlides()
-        app.CommandBars("Tools").Controls("V3 Capture").Execute()
+        Click()
         app.Windows(1).Selection.SlideRange = app.ActivePresentation.Slides(2)
+        Dim view As SlideShowView
         With app.ActivePresentation.SlideShowSettings
             .StartingSlide = 1
             .EndingSlide = 3
+            view = .Run().View
         End With
-        Dim view = app.ActivePresentation.SlideShowSettings.Run().View
         view.Next()
         view.Next()
         Assert.Equal({"00:00:00 1 ""Agenda""", "00:00:00 2 ""Étude à faire""", "00:00:00 3 ""Slide #3""", "00:00:00 ""END"""}, EndShow(view))
@@ -73,7 +78,7 @@ Public Class ShowTests
     <Fact>
     Public Sub AStartThatFailsEndsListening()
         app.Windows(1).Selection.SlideRange = Nothing
-        app.CommandBars("Tools").Controls("V3 Capture").Execute()
+        Click()
         Say("start")
         Await(Function() objCom Is Nothing)
         app.Windows(1).Selection.SlideRange = app.ActivePresentation.Slides(1)
