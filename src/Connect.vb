@@ -86,7 +86,7 @@ Public Class Connect
         Next
 
         '' Add a command bar button to the Standard menubar.
-        objCommandBarButton = commandBarStandard.Controls.Add(1)
+        objCommandBarButton = commandBarStandard.Controls.Add(MsoControlType.msoControlButton)
         '' Set the button caption and other properties.
         With objCommandBarButton
             .Caption = "V3 Capture"  '' Text shown on the menu.
