@@ -171,7 +171,7 @@ Public Class Connect
     End Sub
 
 
-    Private Sub applicationObject_SlideShowBegin(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow) Handles powerapp.SlideShowBegin
+    Private Sub powerapp_SlideShowBegin(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow) Handles powerapp.SlideShowBegin
         If EnrgistrerFichier Then
             Dim numslide As Integer
 
@@ -193,7 +193,7 @@ Public Class Connect
 
     End Sub
 
-    Private Sub applicationObject_SlideShowNextSlide(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow) Handles powerapp.SlideShowNextSlide
+    Private Sub powerapp_SlideShowNextSlide(ByVal Wn As Microsoft.Office.Interop.PowerPoint.SlideShowWindow) Handles powerapp.SlideShowNextSlide
         If EnrgistrerFichier Then
             Dim numslide As Integer
 
@@ -215,7 +215,7 @@ Public Class Connect
     End Sub
 
 
-    Private Sub applicationObject_SlideShowEnd(ByVal Pres As Microsoft.Office.Interop.PowerPoint.Presentation) Handles powerapp.SlideShowEnd
+    Private Sub powerapp_SlideShowEnd(ByVal Pres As Microsoft.Office.Interop.PowerPoint.Presentation) Handles powerapp.SlideShowEnd
         ' Capture stops on every show end, even when recording was never started.
         StopCapture()
 
