@@ -118,7 +118,7 @@ Public Class ComSocketUdp
     Public Function Recevoir() As String
         Dim code As Byte
         Dim idx As Integer
-        Dim data() As Byte = Array.CreateInstance(Type.GetType("System.Byte"), 1024)
+        Dim data(1023) As Byte
         Dim msg As String = Nothing
 
         Try
@@ -165,7 +165,7 @@ Public Class ComSocketUdp
     ''' Try block.
     ''' </summary>
     Public Function Envoyer(ByVal message As String) As String
-        Dim buf() As Byte = System.Text.Encoding.UTF8.GetBytes(message.ToCharArray)
+        Dim buf() As Byte = System.Text.Encoding.UTF8.GetBytes(message)
 
         Dim vbSock_envoi As Socket = Nothing
         Try
