@@ -71,7 +71,6 @@ Module modFonctions
                 System.IO.File.Move(sPathTimingInfo, CheminEnreg & strNomFichierRecu & ".log")
             Catch ex As System.Exception
                 Dim message As String
-                message = Nothing
                 If Not CheminEnreg.Equals(String.Empty) Then
                     message = CheminEnreg & "\" & sTimingFileName
                     Try
@@ -161,7 +160,7 @@ ErrHandler:
             While (System.Threading.Thread.CurrentThread.ThreadState <> Threading.ThreadState.Aborted) And (System.Threading.Thread.CurrentThread.ThreadState <> Threading.ThreadState.AbortRequested) And (System.Threading.Thread.CurrentThread.ThreadState <> Threading.ThreadState.Suspended)
                 message = objCom.Recevoir
                 If Not message Is Nothing Then
-                    tempTab = message.Split(CChar("#"))
+                    tempTab = message.Split("#"c)
                     If tempTab.Length > 1 Then
                         CheminEnreg = tempTab(0) & "\"
                         strNomFichierRecu = tempTab(1)
@@ -206,9 +205,8 @@ ErrHandler:
     End Sub
 
     Sub StopCapture()
-        Dim message As String
         If Not objCom Is Nothing Then
-            message = objCom.Envoyer("stop")
+            objCom.Envoyer("stop")
         End If
     End Sub
 
