@@ -1,6 +1,6 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-' Jobs 1 and 2: the host loads and unloads the add-in.
+' The host loads and unloads the add-in.
 Public Class AddInTests
     Private ReadOnly app As New Application({"Agenda"})
     Private ReadOnly addIn As IDTExtensibility2 = New Connect

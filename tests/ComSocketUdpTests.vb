@@ -1,4 +1,4 @@
-' Job 9: one UDP text datagram sent or received per call.
+' One UDP text datagram sent or received per call.
 Public Class ComSocketUdpTests
     Private ReadOnly receiver As New ComSocketUdp("127.0.0.1", 10011, 10010)
     Private ReadOnly sender As New ComSocketUdp("127.0.0.1", 10010, 10011)

@@ -1,4 +1,4 @@
-' Jobs 3 to 7: the button's click, and the recorder's messages, with this test as the recorder.
+' The button's click, and the recorder's messages, with this test as the recorder.
 Public Class ShowTests
     Implements IDisposable
     Private ReadOnly app As New Application({"Agenda", "Étude à faire", ""})

@@ -1,4 +1,4 @@
-' The timing log's rules (jobs 5 and 6), through modFonctions.
+' The timing log's rules, through modFonctions.
 Public Class TimingTests
     <Fact>
     Public Sub EntriesCountTheTimeSinceTheShowsStart()
