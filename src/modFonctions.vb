@@ -187,9 +187,6 @@ ErrHandler:
                     End If
                 End If
             End While
-        Catch ex As Threading.ThreadAbortException
-            objCom.Dispose()
-            objCom = Nothing
         Catch ex As System.Exception
             objCom.Dispose()
             objCom = Nothing
